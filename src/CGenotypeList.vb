@@ -53,12 +53,14 @@ Public Class CGenotypeList
         mAlleleIDs = New String(999) {}
 
         ' Separate strGenotypes to single line genotypes
-        Dim delim1(0), delim2(1) As Char
+        Dim delim1(1), delim2(1) As Char
         Dim lf As Integer
         Dim i As Integer, k As Integer, Tab_index As Integer, Space_index As Integer
-        ' vbCrLf assigned to a Char keeps only its first character, CR, so the text is split on
-        ' CR. The LF left at the start of each following line is removed by the Trim below.
+        ' vbCrLf assigned to a Char keeps only its first character, CR. With LF beside it the text
+        ' is split on both, so CRLF and LF lists are read alike; the empty piece between the CR
+        ' and LF of a CRLF is skipped as an empty line below.
         delim1(0) = vbCrLf
+        delim1(1) = vbLf
         delim2(0) = vbTab
         delim2(1) = " "
         Dim genolines() As String = strGenotypes.Split(delim1)

@@ -18,6 +18,15 @@ Public Class GenotypeListTests
         Assert.Equal(1, data.NObs(0, 0))
         Assert.Equal(1, data.NObs(1, 2))
         Assert.Equal(1, data.NObs(0, 2))
+
+        Dim crlf = Read(FormTests.List), lf = Read(FormTests.List.Replace(vbCrLf, vbLf))
+        Assert.Equal(8, lf.NGenotypes)
+        Assert.Equal(crlf.AlleleIDs, lf.AlleleIDs)
+        For i = 0 To 2
+            For j = i To 2
+                Assert.Equal(crlf.NObs(i, j), lf.NObs(i, j))
+            Next
+        Next
     End Sub
 
     <Fact>
