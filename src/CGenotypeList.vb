@@ -681,7 +681,7 @@ continue_points:
 
         NG = Me.NGenotypes
         If allele1 = allele2 Then
-            NexpLevene = (Nj * (Nj - 1)) / (4 * NG - 1)
+            NexpLevene = (Nj * (Nj - 1)) / (4 * NG - 2)
         End If
         If allele1 <> allele2 Then
             ' Heterozygote expectation Ni·Nj/(2NG−1). For example, 3 and 5 copies among 10

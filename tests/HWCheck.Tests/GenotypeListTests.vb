@@ -32,15 +32,17 @@ Public Class GenotypeListTests
     <Fact>
     Public Sub ExactDistributions_AddUpToOne_AndTailsMeet()
         Dim data = Read(FormTests.List)
-        Dim homos, heteros As Double
+        Dim homos, heteros, mean As Double
         For n = 0 To 3
             homos += data.PNHomos(n, 0)
+            mean += n * data.PNHomos(n, 0)
         Next
         For n = 0 To 5
             heteros += data.PNHeteros(n, 0, 1)
         Next
         Assert.Equal(1.0, homos, 6)
         Assert.Equal(1.0, heteros, 6)
+        Assert.Equal(mean, data.NexpLevene(0, 0), 6)
         Assert.Equal(1.0, data.PNObsHomosOrMore(0, 2) + data.PNObsHomosOrLess(0, 1), 6)
         Assert.Equal(1.0, data.PNObsHeterosOrMore(0, 1, 2) + data.PNObsHeterosOrLess(0, 1, 1), 6)
     End Sub
