@@ -11,6 +11,7 @@ Partial Class frmHWCheck
     Friend WithEvents Label2 As System.Windows.Forms.Label
     Friend WithEvents buttonClear As System.Windows.Forms.Button
     Friend WithEvents txtOutput As System.Windows.Forms.RichTextBox
+    Friend WithEvents buttonSimulate As System.Windows.Forms.Button
 
 
 #Region " Windows Form Designer generated code "
@@ -40,6 +41,7 @@ Partial Class frmHWCheck
         Me.Label3 = New System.Windows.Forms.Label
         Me.buttonClear = New System.Windows.Forms.Button
         Me.buttonCopy = New System.Windows.Forms.Button
+        Me.buttonSimulate = New System.Windows.Forms.Button
         Me.SuspendLayout()
         '
         'txtOutput
@@ -126,11 +128,21 @@ Partial Class frmHWCheck
         Me.buttonCopy.TabIndex = 8
         Me.buttonCopy.Text = "Copy"
         '
+        'buttonSimulate
+        '
+        Me.buttonSimulate.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
+        Me.buttonSimulate.Location = New System.Drawing.Point(480, 76)
+        Me.buttonSimulate.Name = "buttonSimulate"
+        Me.buttonSimulate.RightToLeft = System.Windows.Forms.RightToLeft.No
+        Me.buttonSimulate.Size = New System.Drawing.Size(200, 24)
+        Me.buttonSimulate.TabIndex = 9
+        Me.buttonSimulate.Text = "Check probabilities by simulation"
+        '
         'frmHWCheck
         '
         Me.AutoScaleBaseSize = New System.Drawing.Size(5, 13)
         Me.ClientSize = New System.Drawing.Size(696, 485)
-        Me.Controls.AddRange(New System.Windows.Forms.Control() {Me.buttonCopy, Me.buttonClear, Me.Label3, Me.Label2, Me.Label1, Me.txtGenotypes, Me.buttonCheck, Me.txtOutput})
+        Me.Controls.AddRange(New System.Windows.Forms.Control() {Me.buttonSimulate, Me.buttonCopy, Me.buttonClear, Me.Label3, Me.Label2, Me.Label1, Me.txtGenotypes, Me.buttonCheck, Me.txtOutput})
         Me.MinimumSize = New System.Drawing.Size(650, 400)
         Me.Name = "frmHWCheck"
         Me.Text = "HW-QuickCheck"

@@ -158,7 +158,7 @@ Public Class frmHWCheck
     ''' Lists, for each genotype, its simulated probability next to the theoretical probability of
     ''' its observed count from PNHomos or PNHeteros.
     ''' </summary>
-    Private Sub CheckProbabilitiesBySimulation(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub CheckProbabilitiesBySimulation(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles buttonSimulate.Click
 
         'Checks the theoretical genotype probabilities by simulation
 

@@ -43,6 +43,21 @@ Public Class FormTests
     End Sub
 
     <Fact>
+    Public Sub Simulate_ListsSimulatedBesideExactProbability()
+        Using form = ShownForm(List)
+            form.buttonSimulate.PerformClick()
+            Dim lines = form.txtOutput.Text.Split(New String() {vbCrLf}, StringSplitOptions.RemoveEmptyEntries)
+            Assert.Equal(6, lines.Length)
+            Assert.StartsWith("12/12" & vbTab, lines(0))
+            Assert.EndsWith(vbTab & "0.3916", lines(0))
+            For Each line As String In lines
+                Dim cells = line.Split(CChar(vbTab))
+                Assert.Equal(CDbl(cells(2)), CDbl(cells(1)), 0.02)
+            Next
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub Copy_PutsOutputOnClipboard()
         Using form = ShownForm(List)
             form.txtOutput.Text = "SUMMARY" & vbCrLf & "Sample size: 8"

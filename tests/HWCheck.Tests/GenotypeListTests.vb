@@ -56,9 +56,9 @@ Public Class GenotypeListTests
         Assert.Equal(16 / 3, CDbl(data.UStat(New Integer() {0, 0, 0, 1, 2, 2, -1, -1})), 9)
 
         Dim p(,) As Double = data.PValueGenotypes_Simulation()
-        Assert.Equal(data.PNObsHomosOrMore(0, 1), p(0, 0), 1)
-        Assert.Equal(data.PNObsHeterosOrLess(0, 1, 1), p(0, 1), 1)
-        Assert.Equal(data.PNObsHeterosOrLess(1, 2, 1), p(1, 2), 1)
+        Assert.Equal(data.PNObsHomosOrMore(0, 1), p(0, 0), 0.02)
+        Assert.Equal(data.PNObsHeterosOrLess(0, 1, 1), p(0, 1), 0.02)
+        Assert.Equal(data.PNObsHeterosOrLess(1, 2, 1), p(1, 2), 0.02)
     End Sub
 
 End Class
