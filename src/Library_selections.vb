@@ -23,7 +23,7 @@ Sub RandomizeArray(ByRef integers() As Integer)
     Dim i As Integer, ix As Integer
 
     For i = 0 To UBound(integers)
-        ix = RandomInteger(0, UBound(integers))
+        ix = RandomInteger(i, UBound(integers))
         SwapIntegers(integers(i), integers(ix))
     Next
 

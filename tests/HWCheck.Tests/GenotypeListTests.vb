@@ -59,6 +59,19 @@ Public Class GenotypeListTests
         Assert.Equal(data.PNObsHomosOrMore(0, 1), p(0, 0), 0.02)
         Assert.Equal(data.PNObsHeterosOrLess(0, 1, 1), p(0, 1), 0.02)
         Assert.Equal(data.PNObsHeterosOrLess(1, 2, 1), p(1, 2), 0.02)
+
+        ' Each order of three values comes out of one shuffle about a sixth of the time.
+        Dim orders As New Dictionary(Of String, Integer)
+        For n = 1 To 60000
+            Dim values = New Integer() {0, 1, 2}
+            RandomizeArray(values)
+            Dim order = String.Join("", values)
+            orders(order) = If(orders.ContainsKey(order), orders(order), 0) + 1
+        Next
+        Assert.Equal(6, orders.Count)
+        For Each count In orders.Values
+            Assert.Equal(1 / 6, count / 60000, 0.01)
+        Next
     End Sub
 
 End Class
