@@ -261,36 +261,35 @@ continue_points:
     Public Function PNHeteros(ByVal Nij As Integer, ByVal allele1 As Integer, ByVal allele2 As Integer) As Double
         Dim NG As Integer, Ni, Nj As Integer
         Dim Nii As Integer, Njj As Integer
-        Dim Nkk As Integer
+        Dim maxNjj As Integer
         Dim Nk As Integer
-        Dim Ngk As Integer
-        Dim iii, jjj As Integer
+        Dim Nkk As Integer
+        Dim Nik, Njk As Integer
         Dim PNij, PNow As Double
-        Dim Nhetpossible As Integer
+        Dim maxNii As Integer
 
         NG = Me.NGenotypes
         Ni = Me.mAlleleCounts(allele1)
         Nj = Me.mAlleleCounts(allele2)
         Nk = 2 * NG - Ni - Nj
-        Nhetpossible = Ni - Nij
-        Nhetpossible = Int(Nhetpossible / 2)
-        Nkk = Int((Nj - Nij) / 2)
+        maxNii = Ni - Nij
+        maxNii = Int(maxNii / 2)
+        maxNjj = Int((Nj - Nij) / 2)
 
         PNij = 0
-        ' The loop variable named Njj is passed in the i/i position and Nii in the j/j position.
-        ' iii and jjj are the leftover i/k and j/k counts, and Ngk is the k/k count. Any
-        ' combination with a negative count is skipped.
-        For Njj = 0 To Nhetpossible
-            For Nii = 0 To Nkk
-                iii = Ni - Nij - (2 * Njj)
-                jjj = Nj - Nij - (2 * Nii)
-                Ngk = NG - Njj - Nii - iii - jjj - Nij
-                If iii >= 0 And jjj >= 0 And Ngk >= 0 Then
-                    PNow = Me.PGenotypes3Alleles(Njj, Nij, iii, Nii, jjj, Ngk, Ni, Nj, Nk)
+        ' Nii and Njj run over the i/i and j/j counts. Nik and Njk are the leftover i/k and j/k
+        ' counts, and Nkk is the k/k count. Any combination with a negative count is skipped.
+        For Nii = 0 To maxNii
+            For Njj = 0 To maxNjj
+                Nik = Ni - Nij - (2 * Nii)
+                Njk = Nj - Nij - (2 * Njj)
+                Nkk = NG - Nii - Njj - Nik - Njk - Nij
+                If Nik >= 0 And Njk >= 0 And Nkk >= 0 Then
+                    PNow = Me.PGenotypes3Alleles(Nii, Nij, Nik, Njj, Njk, Nkk, Ni, Nj, Nk)
                     PNij = PNij + PNow
                 End If
-            Next Nii
-        Next Njj
+            Next Njj
+        Next Nii
         PNHeteros = PNij
     End Function
 
