@@ -888,18 +888,18 @@ continue_points:
     Public Function HexpLevene() As Double
         Dim alleleindex1, alleleindex2 As Integer
         Dim NG As Integer
-        Dim Pfreq1, Pfreq2 As Integer
+        Dim Ni, Nj As Integer
 
         NG = Me.NGenotypes
 
         For alleleindex1 = 0 To Me.mNAlleles - 1
-            Pfreq1 = Me.mAlleleCounts(alleleindex1)
+            Ni = Me.mAlleleCounts(alleleindex1)
             For alleleindex2 = alleleindex1 + 1 To Me.mNAlleles - 1
-                Pfreq2 = Me.mAlleleCounts(alleleindex2)
+                Nj = Me.mAlleleCounts(alleleindex2)
                 ' Sums Ni·Nj/(2NG−1) over every unordered pair of distinct alleles, then divides
                 ' by NG. Example: 3 and 7 copies among 5 genotypes give 21/9 ≈ 2.33 heterozygotes,
                 ' which is 0.47 as a fraction.
-                HexpLevene = HexpLevene + (((PFreq1 * Pfreq2) / (2 * NG - 1)))
+                HexpLevene = HexpLevene + (((Ni * Nj) / (2 * NG - 1)))
             Next
         Next
         Return HexpLevene / Me.NGenotypes
