@@ -53,16 +53,13 @@ Public Class CGenotypeList
         mAlleleIDs = New String(999) {}
 
         ' Separate strGenotypes to single line genotypes
-        Dim delim1(1), delim2(1) As Char
-        Dim lf As Integer
+        Dim delim1(1) As Char
         Dim i As Integer, k As Integer, Tab_index As Integer, Space_index As Integer
         ' vbCrLf assigned to a Char keeps only its first character, CR. With LF beside it the text
         ' is split on both, so CRLF and LF lists are read alike; the empty piece between the CR
         ' and LF of a CRLF is skipped as an empty line below.
         delim1(0) = vbCrLf
         delim1(1) = vbLf
-        delim2(0) = vbTab
-        delim2(1) = " "
         Dim genolines() As String = strGenotypes.Split(delim1)
         Dim NGenoLines As Integer = genolines.GetUpperBound(0) + 1
         ' One row per input line is enough, because each line yields at most one genotype.
@@ -299,7 +296,6 @@ continue_points:
     Public Function PGenotypes3Alleles(ByVal Nii As Integer, ByVal Nij As Integer, ByVal Nik As Integer, ByVal Njj As Integer, ByVal Njk As Integer, ByVal Nkk As Integer, ByVal Ni As Integer, ByVal Nj As Integer, ByVal Nk As Integer) As Double
         Dim logPTot As Double
         Dim NG As Integer
-        Dim irow As Integer
 
         NG = Me.NGenotypes
 
@@ -438,32 +434,23 @@ continue_points:
     ''' Lower tail of PNHomos, from 0 up to the observed count.
     ''' </summary>
     Public Function PNObsHomosOrLess(ByVal allele As Integer, ByVal Nii_obs As Integer) As Double
-        Dim ni As Integer
         Dim NN As Integer
         Dim PSum As Double
 
-        ni = Me.mAlleleCounts(allele)
         For NN = 0 To Nii_obs
             PSum = PSum + Me.PNHomos(NN, allele)
         Next
         PNObsHomosOrLess = PSum
     End Function
     Public Function PNObsHeterosOrLess(ByVal allele1 As Integer, ByVal allele2 As Integer, ByVal Nij_obs As Integer) As Double
-        Dim NG As Integer
         Dim ni As Integer
         Dim Nj As Integer
-        Dim Ntot As Integer
-        Dim minNHet As Integer
-        Dim minIndex As Integer
         Dim Nij As Integer
         Dim PNow As Double
         Dim minPossible As Integer
 
-        NG = Me.NGenotypes
         ni = Me.mAlleleCounts(allele1)
         Nj = Me.mAlleleCounts(allele2)
-        Ntot = 2 * NG - ni - Nj
-        minNHet = System.Math.Min(ni, Nj)
         ' With only two alleles, a singleton cannot form a homozygote and must sit in the one
         ' heterozygote class. Zero i/j heterozygotes is then impossible, so the sum starts at 1.
         If Me.NAlleles = 2 And System.Math.Min(ni, Nj) = 1 Then minPossible = 1 Else minPossible = 0
@@ -475,23 +462,17 @@ continue_points:
         PNObsHeterosOrLess = PSum
     End Function
     Public Function PNObsHeterosOrMore(ByVal allele1 As Integer, ByVal allele2 As Integer, ByVal Nij_obs As Integer) As Double
-        Dim NG As Integer
         Dim ni As Integer
         Dim Nj As Integer
-        Dim Ntot As Integer
         Dim maxNij As Integer
         Dim Nij As Integer
         Dim PNow As Double
-        Dim minPossible As Integer
 
-        NG = Me.NGenotypes
         ni = Me.mAlleleCounts(allele1)
         Nj = Me.mAlleleCounts(allele2)
-        Ntot = 2 * NG - ni - Nj
         ' Each i/j heterozygote uses one copy of each allele, so there can be at most min(ni, Nj)
         ' of them.
         maxNij = System.Math.Min(ni, Nj)
-        If Me.NAlleles = 2 And System.Math.Min(ni, Nj) = 1 Then minPossible = 1 Else minPossible = 0
         Dim PSum As Double
         For Nij = Nij_obs To maxNij
             PNow = Me.PNHeteros(Nij, allele1, allele2)
@@ -514,10 +495,9 @@ continue_points:
         Dim NSim(,) As Integer
         Dim NRand As Integer
         Dim randomlist() As Integer
-        Dim k, l As Integer
+        Dim k As Integer
         Dim alleleindex1, alleleindex2 As Integer
         Dim ia, ib As Integer
-        Dim NGT As Integer
 
         ReDim NObsGreater(mNAlleles - 1, mNAlleles - 1)
         ReDim NObs(mNAlleles - 1, mNAlleles - 1)
@@ -601,10 +581,9 @@ continue_points:
         Dim NSim(,) As Integer
         Dim NRand As Integer
         Dim randomlist() As Integer
-        Dim k, l As Integer
+        Dim k As Integer
         Dim alleleindex1, alleleindex2 As Integer
         Dim ia, ib As Integer
-        Dim NGT As Integer
 
         ReDim Nprob(mNAlleles - 1, mNAlleles - 1)
         ReDim NObs(mNAlleles - 1, mNAlleles - 1)
@@ -691,7 +670,6 @@ continue_points:
     End Function
     Public Function HW_CompareObsExp() As String
         Dim i, j As Integer, Nobs As Integer
-        Dim P_Obs As Double
         Dim Nexp As Double
         Dim P_Obs_MoreTowardsAssosiation As Double
         Dim strout As String
@@ -807,7 +785,7 @@ continue_points:
     '--------------------------------------------------------------------------------------------
     Public Function HWTestPValueNHets(ByVal NRandomizations As Integer) As Double
         Dim TemplistGenotypes() As Integer
-        Dim i, irand As Integer
+        Dim i As Integer
         Dim ExpectedNhets As Double
         Dim NHetsObs, NHetsRand As Integer
         Dim PValue As Double
