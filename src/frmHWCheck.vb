@@ -193,7 +193,7 @@ Public Class frmHWCheck
             ' j starts at i so each unordered allele pair is listed once; i = j is the homozygote.
             For j = i To mData.NAlleles - 1
 
-                strOutput += "" & mData.AlleleIDs(i) & "/" & mData.AlleleIDs(j) & vbTab
+                strOutput += mData.AlleleIDs(i) & "/" & mData.AlleleIDs(j) & vbTab
                 strOutput += Format(PSim(i, j), "0.0000") & vbTab
 
                 'Find the theoretical probability
